@@ -429,9 +429,9 @@ Imports Autodesk.AutoCAD.Colors
                                 ' recomputed so a whole number of teeth fits the length exactly.
                                 ' Example: length 10, width 3.3 and scale 1 give 1.1, then 10 /
                                 ' 1.1 = 9.09, which rounds to 9 teeth at spacing 1.111. Math.Round
-                                ' rounds half to even, so 2.5 becomes 2.
+                                ' rounds half to even, so 2.5 becomes 2. At least one tooth is drawn.
                                 Dim distance As Double = (BreiteElementeNichtparallel / 3) * pHatchScale
-                                Dim HatchArc As Integer = CInt(Math.Round(BreiteElementeParallel / distance, 0))
+                                Dim HatchArc As Integer = Math.Max(1, CInt(Math.Round(BreiteElementeParallel / distance, 0)))
                                 distance = BreiteElementeParallel / HatchArc
 
                                 Dim pBoudaryPolyline2d As New Polyline
@@ -460,7 +460,7 @@ Imports Autodesk.AutoCAD.Colors
 
                             Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(1), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(1), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(2), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(2)
                                 Dim distance As Double = (BreiteElementeNichtparallel / 3) * pHatchScale
-                                Dim HatchArc As Integer = CInt(Math.Round(BreiteElementeParallel / distance, 0))
+                                Dim HatchArc As Integer = Math.Max(1, CInt(Math.Round(BreiteElementeParallel / distance, 0)))
                                 distance = BreiteElementeParallel / HatchArc
                                 ' The loops rise half a spacing from each edge, so the width must
                                 ' exceed the spacing. At equality, the crests from both edges
@@ -725,7 +725,7 @@ Imports Autodesk.AutoCAD.Colors
 
     <Browsable(True)>
     <DisplayName("Füllung Skalierung")>
-    <DefaultValue(0)>
+    <DefaultValue(1.0)>
     <Description("Skalierung der Füllung (> 0.0). " & vbNewLine & "Filling/hatch scaling (> 0.0).")>
     <Category("Function-Details")>
     Public Property HatchScale As Double

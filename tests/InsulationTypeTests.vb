@@ -30,6 +30,8 @@ Public Class InsulationTypeTests
         Assert.Equal(1.5, Loops.GetPoint2dAt(9).X, 6)
         Assert.Equal(3, Loops.GetPoint2dAt(9).Y, 6)
         Assert.Equal(10, Loops.GetPoint2dAt(60).X, 6)
+        ' Width 10 on length 1 still gets one loop.
+        Assert.Equal(7, CType(Draw("Weich", "0,0", "1,0", "0,10").Entities(1), Polyline).NumberOfVertices)
     End Sub
 
     <Fact>

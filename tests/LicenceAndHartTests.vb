@@ -32,6 +32,10 @@ Public Class LicenceAndHartTests
         Assert.Equal(5, Zigzag.GetPoint2dAt(20).X, 6)
         Assert.Equal(15, Zigzag.GetPoint2dAt(20).Y, 6)
         Assert.All(Items, Sub(Item) Assert.Equal("DÄMMUNG", Item.Layer))
+        ' Width 10 on length 1 still gets one tooth.
+        Dim Wide As New Drawing
+        Assert.True(Wide.Run(New LicensedDaemmung, "0,0", "1,0", "0,10"))
+        Drawing.AssertVertices(Wide.Entities(1), 0, 0, 0, 0.5, 10, 0, 1, 0, 0)
     End Sub
 
 End Class
