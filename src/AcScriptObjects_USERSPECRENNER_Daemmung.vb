@@ -301,11 +301,11 @@ Imports Autodesk.AutoCAD.Colors
                     ' and in the hatch Select below. Types 0, 1, 2 and 6 use the plain four-corner
                     ' rectangle. A value matching no case adds no vertices.
                     Select Case pInsulationTypeName
-                        Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(0), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(0), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(1), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(1), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(2), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(2), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(6), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(6)
+                        Case InsulationTypeConverter.pAlignmentsToShowDE(0), InsulationTypeConverter.pAlignmentsToShowEN(0), InsulationTypeConverter.pAlignmentsToShowDE(1), InsulationTypeConverter.pAlignmentsToShowEN(1), InsulationTypeConverter.pAlignmentsToShowDE(2), InsulationTypeConverter.pAlignmentsToShowEN(2), InsulationTypeConverter.pAlignmentsToShowDE(6), InsulationTypeConverter.pAlignmentsToShowEN(6)
                             For Each pt3Cur As Point3d In Point3FourCol
                                 pBorderPolylineHochkant.AddVertexAt(pBorderPolylineHochkant.NumberOfVertices, New Point2d(pt3Cur.X, pt3Cur.Y), 0, 0, 0)
                             Next
-                        Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(3), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(3)
+                        Case InsulationTypeConverter.pAlignmentsToShowDE(3), InsulationTypeConverter.pAlignmentsToShowEN(3)
 
                             Dim angleDraw As Double = Tan(0.5404195)
                             Dim offsetLenth As Double = BreiteElementeNichtparallel * 0.3
@@ -331,7 +331,7 @@ Imports Autodesk.AutoCAD.Colors
                             pBorderPolylineHochkant.TransformBy(Matrix3d.Displacement(Point3d.Origin.GetVectorTo(Point3FourCol(0))))
 
 
-                        Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(4), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(4)
+                        Case InsulationTypeConverter.pAlignmentsToShowDE(4), InsulationTypeConverter.pAlignmentsToShowEN(4)
 
                             Dim angleDraw As Double = Tan(0.237)
                             Dim offsetLenth As Double = BreiteElementeNichtparallel * 0.8
@@ -347,7 +347,7 @@ Imports Autodesk.AutoCAD.Colors
                             pBorderPolylineHochkant.AddVertexAt(3, New Point2d(Point3Col(2).X, Point3Col(2).Y), -angleDraw, 0, 0)
 
 
-                        Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(5), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(5)
+                        Case InsulationTypeConverter.pAlignmentsToShowDE(5), InsulationTypeConverter.pAlignmentsToShowEN(5)
 
                             ' p13 is the midpoint between the picked third point and corner 2. p15
                             ' is p13 moved by corner 1 minus corner 2, which puts it back on the
@@ -424,7 +424,7 @@ Imports Autodesk.AutoCAD.Colors
 
                         Select Case pInsulationTypeName
 
-                            Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(0), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(0)
+                            Case InsulationTypeConverter.pAlignmentsToShowDE(0), InsulationTypeConverter.pAlignmentsToShowEN(0)
                                 ' Spacing is a third of the width times HatchScale. It is then
                                 ' recomputed so a whole number of teeth fits the length exactly.
                                 ' Example: length 10, width 3.3 and scale 1 give 1.1, then 10 /
@@ -458,7 +458,7 @@ Imports Autodesk.AutoCAD.Colors
                                 AcTrReg.AddNewlyCreatedDBObject(pBoudaryPolyline2d, True)
 
 
-                            Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(1), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(1), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(2), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(2)
+                            Case InsulationTypeConverter.pAlignmentsToShowDE(1), InsulationTypeConverter.pAlignmentsToShowEN(1), InsulationTypeConverter.pAlignmentsToShowDE(2), InsulationTypeConverter.pAlignmentsToShowEN(2)
                                 Dim distance As Double = (BreiteElementeNichtparallel / 3) * pHatchScale
                                 Dim HatchArc As Integer = Math.Max(1, CInt(Math.Round(BreiteElementeParallel / distance, 0)))
                                 distance = BreiteElementeParallel / HatchArc
@@ -520,18 +520,18 @@ Imports Autodesk.AutoCAD.Colors
 
                             ' Pattern hatches use the outline polylines as associative boundaries.
                             ' HatchRotationDegree affects only these cases.
-                            Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(3), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(3)
+                            Case InsulationTypeConverter.pAlignmentsToShowDE(3), InsulationTypeConverter.pAlignmentsToShowEN(3)
                                 'hatch ansi37
                                 If Not pBorderPolylineHochkant Is Nothing Then
                                     Call createHatch(AcTrReg, ModSp, "ANSI37", pBorderPolylineHochkant, newLayerHatch, AngleMainAxis)
                                 End If
 
-                            Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(4), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(4)
+                            Case InsulationTypeConverter.pAlignmentsToShowDE(4), InsulationTypeConverter.pAlignmentsToShowEN(4)
                                 If Not pBorderPolylineHochkant Is Nothing Then
                                     Call createHatch(AcTrReg, ModSp, "DOTS", pBorderPolylineHochkant, newLayerHatch, AngleMainAxis)
                                 End If
 
-                            Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(5), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(5)
+                            Case InsulationTypeConverter.pAlignmentsToShowDE(5), InsulationTypeConverter.pAlignmentsToShowEN(5)
                                 If Not pBorderPolylineHochkant Is Nothing Then
                                     Call createHatch(AcTrReg, ModSp, "DOTS", pBorderPolylineHochkant, newLayerHatch, AngleMainAxis)
                                 End If
@@ -539,7 +539,7 @@ Imports Autodesk.AutoCAD.Colors
                                     Call createHatch(AcTrReg, ModSp, "ANSI37", pBorderPolylineParallel, newLayerHatch, AngleMainAxis)
                                 End If
 
-                            Case AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowDE(6), AcScriptObjects_USERSPECRENNER_Daemmung.InsulationTypeConverter.pAlignmentsToShowEN(6)
+                            Case InsulationTypeConverter.pAlignmentsToShowDE(6), InsulationTypeConverter.pAlignmentsToShowEN(6)
 
                                 ' The spacer fill is two diagonals, corner 0 to 2 and corner 1 to
                                 ' 3. They are drawn as polylines on the hatch layer, not as a
