@@ -17,8 +17,8 @@ Imports Autodesk.AutoCAD.Colors
     'true= work in 2D only, false means 3D
     Const doWorkIn2D As Boolean = True
     ''' <summary>
-    ''' Holds a key from InsulationTypeConverter.pAlignmentsToUse, not a display text. The default
-    ''' must be one of those keys.
+    ''' Holds a key from InsulationTypeConverter.pInsulationTypesToUse, not a display text. The
+    ''' default must be one of those keys.
     ''' </summary>
     Private pInsulationTypeName As String = "Hart"
     Private pLayerNameHatch As String = "DÄMMUNG"
@@ -295,17 +295,17 @@ Imports Autodesk.AutoCAD.Colors
                     ' entity's layer is left as it is.
                     Dim newLayerBorderPolyline As ObjectId = CBoxToolsCAD.createLayer(AcTrReg, AcadDoc.Database, pLayerNameBorder, False)
 
-                    ' InsulationTypeName holds a key from pAlignmentsToUse, which equals
-                    ' pAlignmentsToShowDE entry for entry, so keys match here through the DE
+                    ' InsulationTypeName holds a key from pInsulationTypesToUse, which equals
+                    ' pInsulationTypesToShowDE entry for entry, so keys match here through the DE
                     ' labels. Changing a DE label without its key stops that type matching here
                     ' and in the hatch Select below. Types 0, 1, 2 and 6 use the plain four-corner
                     ' rectangle. A value matching no case adds no vertices.
                     Select Case pInsulationTypeName
-                        Case InsulationTypeConverter.pAlignmentsToShowDE(0), InsulationTypeConverter.pAlignmentsToShowEN(0), InsulationTypeConverter.pAlignmentsToShowDE(1), InsulationTypeConverter.pAlignmentsToShowEN(1), InsulationTypeConverter.pAlignmentsToShowDE(2), InsulationTypeConverter.pAlignmentsToShowEN(2), InsulationTypeConverter.pAlignmentsToShowDE(6), InsulationTypeConverter.pAlignmentsToShowEN(6)
+                        Case InsulationTypeConverter.pInsulationTypesToShowDE(0), InsulationTypeConverter.pInsulationTypesToShowEN(0), InsulationTypeConverter.pInsulationTypesToShowDE(1), InsulationTypeConverter.pInsulationTypesToShowEN(1), InsulationTypeConverter.pInsulationTypesToShowDE(2), InsulationTypeConverter.pInsulationTypesToShowEN(2), InsulationTypeConverter.pInsulationTypesToShowDE(6), InsulationTypeConverter.pInsulationTypesToShowEN(6)
                             For Each pt3Cur As Point3d In Point3FourCol
                                 pBorderPolylineHochkant.AddVertexAt(pBorderPolylineHochkant.NumberOfVertices, New Point2d(pt3Cur.X, pt3Cur.Y), 0, 0, 0)
                             Next
-                        Case InsulationTypeConverter.pAlignmentsToShowDE(3), InsulationTypeConverter.pAlignmentsToShowEN(3)
+                        Case InsulationTypeConverter.pInsulationTypesToShowDE(3), InsulationTypeConverter.pInsulationTypesToShowEN(3)
 
                             Dim angleDraw As Double = Tan(0.5404195)
                             Dim offsetLenth As Double = BreiteElementeNichtparallel * 0.3
@@ -331,7 +331,7 @@ Imports Autodesk.AutoCAD.Colors
                             pBorderPolylineHochkant.TransformBy(Matrix3d.Displacement(Point3d.Origin.GetVectorTo(Point3FourCol(0))))
 
 
-                        Case InsulationTypeConverter.pAlignmentsToShowDE(4), InsulationTypeConverter.pAlignmentsToShowEN(4)
+                        Case InsulationTypeConverter.pInsulationTypesToShowDE(4), InsulationTypeConverter.pInsulationTypesToShowEN(4)
 
                             Dim angleDraw As Double = Tan(0.237)
                             Dim offsetLenth As Double = BreiteElementeNichtparallel * 0.8
@@ -347,7 +347,7 @@ Imports Autodesk.AutoCAD.Colors
                             pBorderPolylineHochkant.AddVertexAt(3, New Point2d(Point3Col(2).X, Point3Col(2).Y), -angleDraw, 0, 0)
 
 
-                        Case InsulationTypeConverter.pAlignmentsToShowDE(5), InsulationTypeConverter.pAlignmentsToShowEN(5)
+                        Case InsulationTypeConverter.pInsulationTypesToShowDE(5), InsulationTypeConverter.pInsulationTypesToShowEN(5)
 
                             ' p13 is the midpoint between the picked third point and corner 2. p15
                             ' is p13 moved by corner 1 minus corner 2, which puts it back on the
@@ -424,7 +424,7 @@ Imports Autodesk.AutoCAD.Colors
 
                         Select Case pInsulationTypeName
 
-                            Case InsulationTypeConverter.pAlignmentsToShowDE(0), InsulationTypeConverter.pAlignmentsToShowEN(0)
+                            Case InsulationTypeConverter.pInsulationTypesToShowDE(0), InsulationTypeConverter.pInsulationTypesToShowEN(0)
                                 ' Spacing is a third of the width times HatchScale. It is then
                                 ' recomputed so a whole number of teeth fits the length exactly.
                                 ' Example: length 10, width 3.3 and scale 1 give 1.1, then 10 /
@@ -458,7 +458,7 @@ Imports Autodesk.AutoCAD.Colors
                                 AcTrReg.AddNewlyCreatedDBObject(pBoudaryPolyline2d, True)
 
 
-                            Case InsulationTypeConverter.pAlignmentsToShowDE(1), InsulationTypeConverter.pAlignmentsToShowEN(1), InsulationTypeConverter.pAlignmentsToShowDE(2), InsulationTypeConverter.pAlignmentsToShowEN(2)
+                            Case InsulationTypeConverter.pInsulationTypesToShowDE(1), InsulationTypeConverter.pInsulationTypesToShowEN(1), InsulationTypeConverter.pInsulationTypesToShowDE(2), InsulationTypeConverter.pInsulationTypesToShowEN(2)
                                 Dim distance As Double = (BreiteElementeNichtparallel / 3) * pHatchScale
                                 Dim HatchArc As Integer = Math.Max(1, CInt(Math.Round(BreiteElementeParallel / distance, 0)))
                                 distance = BreiteElementeParallel / HatchArc
@@ -520,18 +520,18 @@ Imports Autodesk.AutoCAD.Colors
 
                             ' Pattern hatches use the outline polylines as associative boundaries.
                             ' HatchRotationDegree affects only these cases.
-                            Case InsulationTypeConverter.pAlignmentsToShowDE(3), InsulationTypeConverter.pAlignmentsToShowEN(3)
+                            Case InsulationTypeConverter.pInsulationTypesToShowDE(3), InsulationTypeConverter.pInsulationTypesToShowEN(3)
                                 'hatch ansi37
                                 If Not pBorderPolylineHochkant Is Nothing Then
                                     Call createHatch(AcTrReg, ModSp, "ANSI37", pBorderPolylineHochkant, newLayerHatch, AngleMainAxis)
                                 End If
 
-                            Case InsulationTypeConverter.pAlignmentsToShowDE(4), InsulationTypeConverter.pAlignmentsToShowEN(4)
+                            Case InsulationTypeConverter.pInsulationTypesToShowDE(4), InsulationTypeConverter.pInsulationTypesToShowEN(4)
                                 If Not pBorderPolylineHochkant Is Nothing Then
                                     Call createHatch(AcTrReg, ModSp, "DOTS", pBorderPolylineHochkant, newLayerHatch, AngleMainAxis)
                                 End If
 
-                            Case InsulationTypeConverter.pAlignmentsToShowDE(5), InsulationTypeConverter.pAlignmentsToShowEN(5)
+                            Case InsulationTypeConverter.pInsulationTypesToShowDE(5), InsulationTypeConverter.pInsulationTypesToShowEN(5)
                                 If Not pBorderPolylineHochkant Is Nothing Then
                                     Call createHatch(AcTrReg, ModSp, "DOTS", pBorderPolylineHochkant, newLayerHatch, AngleMainAxis)
                                 End If
@@ -539,7 +539,7 @@ Imports Autodesk.AutoCAD.Colors
                                     Call createHatch(AcTrReg, ModSp, "ANSI37", pBorderPolylineParallel, newLayerHatch, AngleMainAxis)
                                 End If
 
-                            Case InsulationTypeConverter.pAlignmentsToShowDE(6), InsulationTypeConverter.pAlignmentsToShowEN(6)
+                            Case InsulationTypeConverter.pInsulationTypesToShowDE(6), InsulationTypeConverter.pInsulationTypesToShowEN(6)
 
                                 ' The spacer fill is two diagonals, corner 0 to 2 and corner 1 to
                                 ' 3. They are drawn as polylines on the hatch layer, not as a
@@ -805,10 +805,10 @@ Imports Autodesk.AutoCAD.Colors
         ''' three arrays must keep the same length and order, because the index links a key to its
         ''' display texts.
         ''' </summary>
-        Friend Shared pAlignmentsToUse() As String = {"Hart", "Weich", "Steinwolle", "Dichtband", "Anschlussfuge", "Anschlussfuge + Dichtband", "Distanzklotz"} 'NEVER CHANGE!
+        Friend Shared pInsulationTypesToUse() As String = {"Hart", "Weich", "Steinwolle", "Dichtband", "Anschlussfuge", "Anschlussfuge + Dichtband", "Distanzklotz"} 'NEVER CHANGE!
         'Solid, vapour retarder, edge space, closure joint, mineralwool, closure joint + vapour retarder, spacer
-        Friend Shared pAlignmentsToShowDE() As String = {"Hart", "Weich", "Steinwolle", "Dichtband", "Anschlussfuge", "Anschlussfuge + Dichtband", "Distanzklotz"} 'can be changed to any language, this is JUST the display to the user
-        Friend Shared pAlignmentsToShowEN() As String = {"Strong", "Soft", "Steinwolle", "Dichtband", "Anschlussfuge", "Anschlussfuge + Dichtband", "Distanzklotz"} 'can be changed to any language, this is JUST the display to the user
+        Friend Shared pInsulationTypesToShowDE() As String = {"Hart", "Weich", "Steinwolle", "Dichtband", "Anschlussfuge", "Anschlussfuge + Dichtband", "Distanzklotz"} 'can be changed to any language, this is JUST the display to the user
+        Friend Shared pInsulationTypesToShowEN() As String = {"Strong", "Soft", "Steinwolle", "Dichtband", "Anschlussfuge", "Anschlussfuge + Dichtband", "Distanzklotz"} 'can be changed to any language, this is JUST the display to the user
 
         Public Overrides Function GetStandardValuesSupported(ByVal context As ITypeDescriptorContext) As Boolean
             Return True
@@ -827,7 +827,7 @@ Imports Autodesk.AutoCAD.Colors
         ''' </summary>
         Public Overrides Function GetStandardValues(ByVal context As ITypeDescriptorContext) As TypeConverter.StandardValuesCollection
             'use names for lookup!
-            Return New StandardValuesCollection(pAlignmentsToUse)
+            Return New StandardValuesCollection(pInsulationTypesToUse)
         End Function
 
         Public Overrides Function ConvertFrom(ByVal context As ITypeDescriptorContext, ByVal culture As Globalization.CultureInfo, ByVal value As Object) As Object
@@ -837,15 +837,15 @@ Imports Autodesk.AutoCAD.Colors
             Dim bFound As Boolean = False
             ' The display array is chosen by language, so only labels of the current language
             ' match. Nothing matching returns an empty string.
-            Dim pAlignmentsToShow() As String = pAlignmentsToShowEN
+            Dim pInsulationTypesToShow() As String = pInsulationTypesToShowEN
             If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
-                pAlignmentsToShow = pAlignmentsToShowDE
+                pInsulationTypesToShow = pInsulationTypesToShowDE
             End If
-            ' The loop walks the bounds of pAlignmentsToUse but reads pAlignmentsToShow, which
-            ' relies on equal lengths.
-            For x = pAlignmentsToUse.GetLowerBound(0) To pAlignmentsToUse.GetUpperBound(0)
-                If pAlignmentsToShow(x) = CStr(value) Then
-                    valueConv = pAlignmentsToUse(x)
+            ' The loop walks the bounds of pInsulationTypesToUse but reads pInsulationTypesToShow,
+            ' which relies on equal lengths.
+            For x = pInsulationTypesToUse.GetLowerBound(0) To pInsulationTypesToUse.GetUpperBound(0)
+                If pInsulationTypesToShow(x) = CStr(value) Then
+                    valueConv = pInsulationTypesToUse(x)
                     bFound = True
                     Exit For
                 End If
@@ -856,18 +856,18 @@ Imports Autodesk.AutoCAD.Colors
         Public Overrides Function ConvertTo(ByVal context As ITypeDescriptorContext, ByVal culture As Globalization.CultureInfo, ByVal value As Object, ByVal destinationType As Type) As Object
             'input value is just the value, not the display string
             'returns display string!
-            Dim displayString As String = pAlignmentsToShowEN(0)
+            Dim displayString As String = pInsulationTypesToShowEN(0)
             If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
-                displayString = pAlignmentsToShowDE(0)
+                displayString = pInsulationTypesToShowDE(0)
             End If
             Dim bValue As Boolean = False
-            For j = pAlignmentsToUse.GetLowerBound(0) To pAlignmentsToUse.GetUpperBound(0)
+            For j = pInsulationTypesToUse.GetLowerBound(0) To pInsulationTypesToUse.GetUpperBound(0)
                 'get only name
-                If pAlignmentsToUse(j) = CStr(value) Then
+                If pInsulationTypesToUse(j) = CStr(value) Then
                     If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
-                        displayString = pAlignmentsToShowDE(j)
+                        displayString = pInsulationTypesToShowDE(j)
                     Else
-                        displayString = pAlignmentsToShowEN(j)
+                        displayString = pInsulationTypesToShowEN(j)
                     End If
                     bValue = True 'FOUND
                     Exit For
