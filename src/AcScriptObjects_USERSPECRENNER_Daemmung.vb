@@ -544,24 +544,24 @@ Imports Autodesk.AutoCAD.Colors
                                 ' The spacer fill is two diagonals, corner 0 to 2 and corner 1 to
                                 ' 3. They are drawn as polylines on the hatch layer, not as a
                                 ' Hatch.
-                                Dim lineZigZag As New Polyline
-                                lineZigZag.AddVertexAt(0, New Point2d(Point3FourCol(0).X, Point3FourCol(0).Y), 0, 0, 0)
-                                lineZigZag.AddVertexAt(1, New Point2d(Point3FourCol(2).X, Point3FourCol(2).Y), 0, 0, 0)
+                                Dim lineDiagonal02 As New Polyline
+                                lineDiagonal02.AddVertexAt(0, New Point2d(Point3FourCol(0).X, Point3FourCol(0).Y), 0, 0, 0)
+                                lineDiagonal02.AddVertexAt(1, New Point2d(Point3FourCol(2).X, Point3FourCol(2).Y), 0, 0, 0)
                                 If newLayerHatch.IsValid Then
-                                    lineZigZag.LayerId = newLayerHatch
+                                    lineDiagonal02.LayerId = newLayerHatch
                                 End If
-                                ModSp.AppendEntity(lineZigZag)
-                                AcTrReg.AddNewlyCreatedDBObject(lineZigZag, True)
+                                ModSp.AppendEntity(lineDiagonal02)
+                                AcTrReg.AddNewlyCreatedDBObject(lineDiagonal02, True)
 
 
-                                Dim lineZigZag2 As New Polyline
-                                lineZigZag2.AddVertexAt(0, New Point2d(Point3FourCol(1).X, Point3FourCol(1).Y), 0, 0, 0)
-                                lineZigZag2.AddVertexAt(1, New Point2d(Point3FourCol(3).X, Point3FourCol(3).Y), 0, 0, 0)
+                                Dim lineDiagonal13 As New Polyline
+                                lineDiagonal13.AddVertexAt(0, New Point2d(Point3FourCol(1).X, Point3FourCol(1).Y), 0, 0, 0)
+                                lineDiagonal13.AddVertexAt(1, New Point2d(Point3FourCol(3).X, Point3FourCol(3).Y), 0, 0, 0)
                                 If newLayerHatch.IsValid Then
-                                    lineZigZag2.LayerId = newLayerHatch
+                                    lineDiagonal13.LayerId = newLayerHatch
                                 End If
-                                ModSp.AppendEntity(lineZigZag2)
-                                AcTrReg.AddNewlyCreatedDBObject(lineZigZag2, True)
+                                ModSp.AppendEntity(lineDiagonal13)
+                                AcTrReg.AddNewlyCreatedDBObject(lineDiagonal13, True)
 
                         End Select
 
