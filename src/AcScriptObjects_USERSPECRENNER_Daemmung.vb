@@ -243,9 +243,9 @@ Imports Autodesk.AutoCAD.Colors
                     Else
                         ' Passing True extends the line, so a third point beyond either end still
                         ' gives the true perpendicular width.
-                        Dim pt1proj As Point3d = lineMainAxis.GetClosestPointTo(Point3Col(2), True)
+                        Dim pt3proj As Point3d = lineMainAxis.GetClosestPointTo(Point3Col(2), True)
 
-                        BreiteElementeNichtparallel = pt1proj.DistanceTo(Point3Col(2))
+                        BreiteElementeNichtparallel = pt3proj.DistanceTo(Point3Col(2))
                         If BreiteElementeNichtparallel <= 0 Then
 
                             If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
@@ -262,8 +262,8 @@ Imports Autodesk.AutoCAD.Colors
                             ' so the offset is (0,3) and the corners are (0,0), (10,0), (10,3),
                             ' (0,3). The order 0-1-2-3 runs around the rectangle, and the outline
                             ' and the spacer diagonals rely on it.
-                            Dim pt3opp As New Point3d(Point3Col(1).X + (Point3Col(2).X - pt1proj.X), Point3Col(1).Y + (Point3Col(2).Y - pt1proj.Y), Point3Col(1).Z + (Point3Col(2).Z - pt1proj.Z))
-                            Dim pt4opp As New Point3d(Point3Col(0).X + (Point3Col(2).X - pt1proj.X), Point3Col(0).Y + (Point3Col(2).Y - pt1proj.Y), Point3Col(0).Z + (Point3Col(2).Z - pt1proj.Z))
+                            Dim pt3opp As New Point3d(Point3Col(1).X + (Point3Col(2).X - pt3proj.X), Point3Col(1).Y + (Point3Col(2).Y - pt3proj.Y), Point3Col(1).Z + (Point3Col(2).Z - pt3proj.Z))
+                            Dim pt4opp As New Point3d(Point3Col(0).X + (Point3Col(2).X - pt3proj.X), Point3Col(0).Y + (Point3Col(2).Y - pt3proj.Y), Point3Col(0).Z + (Point3Col(2).Z - pt3proj.Z))
                             Point3FourCol.Add(Point3Col(0))
                             Point3FourCol.Add(Point3Col(1))
                             Point3FourCol.Add(pt3opp)
