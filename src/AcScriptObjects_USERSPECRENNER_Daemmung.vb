@@ -309,7 +309,6 @@ Imports Autodesk.AutoCAD.Colors
 
                             Dim angleDraw As Double = Tan(0.5404195)
                             Dim offsetLenth As Double = BreiteElementeNichtparallel * 0.3
-                            Dim offsetLenthToUse As Double = offsetLenth * 2
 
                             ' Built in a local frame, where X runs along the main axis from 0 to
                             ' its length and Y runs from 0 to the width. Both ends are inset by
@@ -334,8 +333,6 @@ Imports Autodesk.AutoCAD.Colors
                         Case InsulationTypeConverter.pInsulationTypesToShowDE(4), InsulationTypeConverter.pInsulationTypesToShowEN(4)
 
                             Dim angleDraw As Double = Tan(0.237)
-                            Dim offsetLenth As Double = BreiteElementeNichtparallel * 0.8
-                            Dim offsetLenthToUse As Double = offsetLenth * 2
 
                             ' Uses the picked corners directly, so no local-frame transform
                             ' follows. The fourth vertex is the raw third point, not corner 3. Its
@@ -834,7 +831,6 @@ Imports Autodesk.AutoCAD.Colors
             'convert from display strings to values!
 
             Dim valueConv As String = ""
-            Dim bFound As Boolean = False
             ' The display array is chosen by language, so only labels of the current language
             ' match. Nothing matching returns an empty string.
             Dim pInsulationTypesToShow() As String = pInsulationTypesToShowEN
@@ -846,7 +842,6 @@ Imports Autodesk.AutoCAD.Colors
             For x = pInsulationTypesToUse.GetLowerBound(0) To pInsulationTypesToUse.GetUpperBound(0)
                 If pInsulationTypesToShow(x) = CStr(value) Then
                     valueConv = pInsulationTypesToUse(x)
-                    bFound = True
                     Exit For
                 End If
             Next
@@ -860,7 +855,6 @@ Imports Autodesk.AutoCAD.Colors
             If CBoxBase.LanguageCodeShort.ToUpper.StartsWith("DE") Then
                 displayString = pInsulationTypesToShowDE(0)
             End If
-            Dim bValue As Boolean = False
             For j = pInsulationTypesToUse.GetLowerBound(0) To pInsulationTypesToUse.GetUpperBound(0)
                 'get only name
                 If pInsulationTypesToUse(j) = CStr(value) Then
@@ -869,7 +863,6 @@ Imports Autodesk.AutoCAD.Colors
                     Else
                         displayString = pInsulationTypesToShowEN(j)
                     End If
-                    bValue = True 'FOUND
                     Exit For
                 End If
             Next
